@@ -100,36 +100,37 @@ Friend Class frmMain
             End If
         End If
 
-        ' Only wow6432Node carries the detection result forward. Every step below writes to both
-        ' hives, HKLM first and then HKCU.
+        ' Every step below writes to both hives, HKLM first and then HKCU. HKCU takes the 32-bit
+        ' node only where the add-in was found there, as the user's Office keys are not redirected.
+        Dim userWow6432Node As String = If(hklmWanted, "", wow6432Node)
         MyMsgBox("HKLM Wanted: " & hklmWanted & vbNewLine & "WOW6432Node: " & wow6432Node, MsgBoxStyle.OkOnly, "Main")
 
         AddToResiliencyAddInList("ElnetoSoftwareEngine.Connect", True, wow6432Node)
-        AddToResiliencyAddInList("ElnetoSoftwareEngine.Connect", False, wow6432Node)
+        AddToResiliencyAddInList("ElnetoSoftwareEngine.Connect", False, userWow6432Node)
 
         UpdateLoadBehavior(True, wow6432Node)
-        UpdateLoadBehavior(False, wow6432Node)
+        UpdateLoadBehavior(False, userWow6432Node)
 
         ' Only the named subkeys are removed. A delete that fails is skipped silently inside the
         ' helper.
         DeleteResiliencyKey("DisabledItems", True, wow6432Node)
-        DeleteResiliencyKey("DisabledItems", False, wow6432Node)
+        DeleteResiliencyKey("DisabledItems", False, userWow6432Node)
 
         DeleteResiliencyKey("CrashingAddinList", True, wow6432Node)
-        DeleteResiliencyKey("CrashingAddinList", False, wow6432Node)
+        DeleteResiliencyKey("CrashingAddinList", False, userWow6432Node)
 
         ' These values are written only under 15.0 and 16.0 Outlook keys that already exist in
         ' that hive.
         AddResiliencyKeyValue("DoNotDisableAddinList", "ElnetoSoftwareEngine.Connect", 1, True, wow6432Node)
-        AddResiliencyKeyValue("DoNotDisableAddinList", "ElnetoSoftwareEngine.Connect", 1, False, wow6432Node)
+        AddResiliencyKeyValue("DoNotDisableAddinList", "ElnetoSoftwareEngine.Connect", 1, False, userWow6432Node)
         ' A registry value name may contain a backslash, so this is one value in the DoNotDisable
         ' key's sibling, not a value in a dtype subkey.
         AddResiliencyKeyValue("NotificationReminderAddinData", "ElnetoSoftwareEngine.Connect\dtype", 0, True, wow6432Node)
-        AddResiliencyKeyValue("NotificationReminderAddinData", "ElnetoSoftwareEngine.Connect\dtype", 0, False, wow6432Node)
+        AddResiliencyKeyValue("NotificationReminderAddinData", "ElnetoSoftwareEngine.Connect\dtype", 0, False, userWow6432Node)
         ' This hex literal is above Integer's positive range, so VB stores it as a negative
         ' Integer. SetValue writes it as a DWORD with the same bits.
         AddResiliencyKeyValue("NotificationReminderAddinData", "ElnetoSoftwareEngine.Connect", &H967A844D, True, wow6432Node)
-        AddResiliencyKeyValue("NotificationReminderAddinData", "ElnetoSoftwareEngine.Connect", &H967A844D, False, wow6432Node)
+        AddResiliencyKeyValue("NotificationReminderAddinData", "ElnetoSoftwareEngine.Connect", &H967A844D, False, userWow6432Node)
 
         lblProgress.Text = "Done"
         System.Windows.Forms.Application.DoEvents()

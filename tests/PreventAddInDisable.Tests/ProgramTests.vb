@@ -55,20 +55,27 @@ Public Class ProgramTests
         Return Nothing
     End Function
 
-    Private Sub AssertEntriesUnderWow6432Node(ByVal hklm As Boolean)
-        Assert.Equal("string:2", GetValue(hklm, "Software\WOW6432Node\Policies\Microsoft\Office\16.0\Outlook\Resiliency\AddinList", EngineKeyName))
-        Dim addInKey As String = "Software\WOW6432Node\Microsoft\Office\Outlook\Addins\" & EngineKeyName
+    Private Sub AssertEntriesUnder(ByVal hklm As Boolean, ByVal softwareKey As String)
+        Assert.Equal("string:2", GetValue(hklm, softwareKey & "Policies\Microsoft\Office\16.0\Outlook\Resiliency\AddinList", EngineKeyName))
+        Dim addInKey As String = softwareKey & "Microsoft\Office\Outlook\Addins\" & EngineKeyName
         Assert.Equal("int:3", GetValue(hklm, addInKey, "LoadBehavior"))
         Assert.Equal("string:Elneto Software Outlook Add-Ins Engine", GetValue(hklm, addInKey, "FriendlyName"))
         Assert.Equal("string:Elneto Software Outlook Add-Ins", GetValue(hklm, addInKey, "Description"))
     End Sub
 
     <Fact>
-    Public Sub HiddenRunWritesBothHivesOnAnEmptyRegistry()
+    Public Sub HiddenRunWithNoRegistrationFoundWritesBothHives()
+        Dim userResiliency As String = "Software\Microsoft\Office\16.0\Outlook\Resiliency\"
+        Directory.CreateDirectory(KeyFolder(False, userResiliency & "DisabledItems"))
+
         RunHidden()
 
-        AssertEntriesUnderWow6432Node(True)
-        AssertEntriesUnderWow6432Node(False)
+        AssertEntriesUnder(True, "Software\WOW6432Node\")
+        ' The user's Office keys are not redirected, so HKCU gets no 32-bit node.
+        AssertEntriesUnder(False, "Software\")
+        Assert.False(Directory.Exists(KeyFolder(False, "Software\WOW6432Node")))
+        Assert.False(Directory.Exists(KeyFolder(False, userResiliency & "DisabledItems")))
+        Assert.Equal("int:1", GetValue(False, userResiliency & "DoNotDisableAddinList", EngineKeyName))
     End Sub
 
     <Fact>
@@ -106,7 +113,7 @@ Public Class ProgramTests
 
         RunHidden()
 
-        AssertEntriesUnderWow6432Node(False)
+        AssertEntriesUnder(False, "Software\")
     End Sub
 
     <Fact>
