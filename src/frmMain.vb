@@ -168,8 +168,8 @@ ErrorZone:
     End Function
 
 	''' <summary>
-	''' Kills every process with this name. Returns True if at least one was found. The first Kill
-	''' that throws jumps to ErrorZone, and any later processes of the same name are left running.
+	''' Kills every process with this name. Returns True if at least one was found. A Kill that
+	''' throws is reported in ErrorZone, and the loop resumes with that process's Close.
 	''' </summary>
 	Private Function DetectAndExitProcess(ByVal processExeName As String) As Boolean
         On Error GoTo ErrorZone
@@ -198,7 +198,7 @@ ErrorZone:
 		
 ErrorZone: 
 		MyMsgBox("Error occurred.  Reason: " & Err.Description, MsgBoxStyle.OKOnly + MsgBoxStyle.ApplicationModal, "DetectAndExitProcess")
-		Return returnValue
+		Resume Next
 		
 	End Function
 
