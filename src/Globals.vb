@@ -1,7 +1,7 @@
 ''' <summary>
 ''' Shared constants for the tool's name, the add-in key names and their registry trees.
 ''' </summary>
-Module Globals_Renamed
+Module Globals
 	Public Const m_friendlyName As String = "Elneto Software Prevent Add-Ins Disabling Tool"
 	Public Const m_elnetoSoftwareTree As String = "Software\VB and VBA Program Settings"
 	Public Const m_outlookAddInsTree As String = "Software\Microsoft\Office\Outlook\AddIns"
