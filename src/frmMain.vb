@@ -304,11 +304,7 @@ ErrorZone:
         Dim returnValue As Boolean = False
         Dim relativeParentKeyName As String
         Dim registryKey As Microsoft.Win32.RegistryKey
-        Dim rights As Integer
         Dim loadBehavior As Integer = -1
-        Dim createdLoadBehaviorEntry As Boolean = False
-
-        rights = 60
 
         relativeParentKeyName = "Software\" & WOW6432Node & "Microsoft\Office\Outlook\Addins\ElnetoSoftwareEngine.Connect"
 
@@ -320,8 +316,6 @@ ErrorZone:
             End If
 
             If Not registryKey Is Nothing Then
-                rights = 64
-
                 ' A missing value reads as 0, so it gets overwritten with 3. Any read moves
                 ' loadBehavior off -1, which skips the create branch below.
                 loadBehavior = CInt(registryKey.GetValue("LoadBehavior", 0))
@@ -354,7 +348,6 @@ ErrorZone:
             registryKey.Dispose()
 
             registryKey = Nothing
-            createdLoadBehaviorEntry = True
 
             MyMsgBox("Created load behavior entry at " & relativeParentKeyName, MsgBoxStyle.OkOnly, "UpdateLoadBehavior")
         End If
