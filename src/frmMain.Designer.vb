@@ -25,7 +25,7 @@ Option Explicit On
         Me.ToolTip1 = New System.Windows.Forms.ToolTip(Me.components)
         Me.lblProgress = New System.Windows.Forms.Label()
         Me.Label1 = New System.Windows.Forms.Label()
-        Me.cmdUninstall = New System.Windows.Forms.Button()
+        Me.cmdContinue = New System.Windows.Forms.Button()
         Me.cmdCancel = New System.Windows.Forms.Button()
         Me.chkShowDebuggingInformationWanted = New System.Windows.Forms.CheckBox()
         Me.SuspendLayout()
@@ -56,15 +56,15 @@ Option Explicit On
         Me.Label1.TabIndex = 3
         Me.Label1.Text = resources.GetString("Label1.Text")
         '
-        'cmdUninstall
+        'cmdContinue
         '
-        Me.cmdUninstall.AutoSize = True
-        Me.cmdUninstall.Location = New System.Drawing.Point(124, 106)
-        Me.cmdUninstall.Name = "cmdUninstall"
-        Me.cmdUninstall.Size = New System.Drawing.Size(95, 26)
-        Me.cmdUninstall.TabIndex = 4
-        Me.cmdUninstall.Text = "C&ontinue"
-        Me.cmdUninstall.UseVisualStyleBackColor = True
+        Me.cmdContinue.AutoSize = True
+        Me.cmdContinue.Location = New System.Drawing.Point(124, 106)
+        Me.cmdContinue.Name = "cmdContinue"
+        Me.cmdContinue.Size = New System.Drawing.Size(95, 26)
+        Me.cmdContinue.TabIndex = 4
+        Me.cmdContinue.Text = "C&ontinue"
+        Me.cmdContinue.UseVisualStyleBackColor = True
         '
         'cmdCancel
         '
@@ -89,7 +89,7 @@ Option Explicit On
         '
         'frmMain
         '
-        Me.AcceptButton = Me.cmdUninstall
+        Me.AcceptButton = Me.cmdContinue
         Me.AutoScaleDimensions = New System.Drawing.SizeF(96.0!, 96.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Dpi
         Me.AutoSize = True
@@ -98,7 +98,7 @@ Option Explicit On
         Me.ClientSize = New System.Drawing.Size(466, 189)
         Me.Controls.Add(Me.chkShowDebuggingInformationWanted)
         Me.Controls.Add(Me.cmdCancel)
-        Me.Controls.Add(Me.cmdUninstall)
+        Me.Controls.Add(Me.cmdContinue)
         Me.Controls.Add(Me.Label1)
         Me.Controls.Add(Me.lblProgress)
         Me.Cursor = System.Windows.Forms.Cursors.Default
@@ -116,7 +116,7 @@ Option Explicit On
     End Sub
     Public WithEvents lblProgress As System.Windows.Forms.Label
     Public WithEvents Label1 As System.Windows.Forms.Label
-    Friend WithEvents cmdUninstall As System.Windows.Forms.Button
+    Friend WithEvents cmdContinue As System.Windows.Forms.Button
     Friend WithEvents cmdCancel As System.Windows.Forms.Button
     Friend WithEvents chkShowDebuggingInformationWanted As System.Windows.Forms.CheckBox
 #End Region

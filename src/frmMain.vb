@@ -8,7 +8,7 @@ Friend Class frmMain
 	Inherits System.Windows.Forms.Form
 	
     ''' <summary>
-    ''' Set only in cmdUninstall_Click when the debugging box is checked, and it gates every
+    ''' Set only in cmdContinue_Click when the debugging box is checked, and it gates every
     ''' MyMsgBox prompt.
     ''' </summary>
     Private m_showErrorMessages As Boolean
@@ -35,10 +35,10 @@ Friend Class frmMain
 
         ' Any command-line argument runs the update hidden, whatever its value.
         If My.Application.CommandLineArgs.Count > 0 Then
-            ' Hiding first means cmdUninstall_Click skips its final Done box, which it shows only
+            ' Hiding first means cmdContinue_Click skips its final Done box, which it shows only
             ' while Visible is True.
             Visible = False
-            cmdUninstall_Click(Me, New System.EventArgs())
+            cmdContinue_Click(Me, New System.EventArgs())
         Else
             lblProgress.Text = "Ready"
         End If
@@ -52,7 +52,7 @@ Friend Class frmMain
     ''' Runs the whole update. Each helper traps its own errors, so one failing hive or version does
     ''' not stop the remaining steps.
     ''' </summary>
-    Private Sub cmdUninstall_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdUninstall.Click
+    Private Sub cmdContinue_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdContinue.Click
         On Error GoTo ErrorZone
 
         If chkShowDebuggingInformationWanted.Checked Then
